@@ -77,7 +77,7 @@ Public Class IMDB
         If sRating = "" Then
             Info.Rating = 0
         Else
-            Info.Rating = Double.Parse(sRating.Split("/".ToCharArray)(0), Globalization.CultureInfo.InvariantCulture)
+            Info.Rating = Double.Parse(sRating.Split("/".ToCharArray)(0), System.Globalization.CultureInfo.InvariantCulture)
         End If
 
         IIf(IsNumeric(sRating), sRating, 0)
@@ -91,12 +91,12 @@ Public Class IMDB
 
         ' Odd and even rows are queried separately, and Union puts every odd row before the even
         ' ones, so page order is not kept.
-        Dim listO = From Mtr As Match In matchesO
+        Dim listO = From Mtr As Match In matchesO.Cast(Of Match)()
                     Let M As Match = Regex.Match(Regex.Match(Mtr.ToString, "<td\sclass=""nm"">(.*?)</td>").ToString, a_pattern)
                     Let chr As String = Regex.Match(Mtr.ToString, "(?<=<td\sclass=""char"">)(.*?)(?=</td>)").ToString
                     Select New Person(HttpUtility.HtmlDecode(M.Groups("name").ToString), HttpUtility.HtmlDecode(chr.ToString), CType(Regex.Match(M.Groups("url").ToString, "(?<=nm).*").ToString.Replace("/", ""), Long))
 
-        Dim listE = From Mtr As Match In matchese
+        Dim listE = From Mtr As Match In matchese.Cast(Of Match)()
                     Let M As Match = Regex.Match(Regex.Match(Mtr.ToString, "<td\sclass=""nm"">(.*?)</td>").ToString, a_pattern)
                     Let chr As String = Regex.Match(Mtr.ToString, "(?<=<td\sclass=""char"">)(.*?)(?=</td>)").ToString
                     Select New Person(HttpUtility.HtmlDecode(M.Groups("name").ToString), HttpUtility.HtmlDecode(chr.ToString), CType(Regex.Match(M.Groups("url").ToString, "(?<=nm).*").ToString.Replace("/", ""), Long))
@@ -128,7 +128,7 @@ Public Class IMDB
         ' Directors stays unset unless both headings are found.
         If index > 0 And indexB > 0 Then
             Dim D As MatchCollection = Regex.Matches(html.Substring(index, indexB - index), a_pattern)
-            Dim list2 = (From M As Match In D
+            Dim list2 = (From M As Match In D.Cast(Of Match)()
                          Where Not M.Groups("name").ToString.Contains("more")
                          Select New Person(HttpUtility.HtmlDecode(M.Groups("name").ToString), CType(Regex.Match(M.Groups("url").ToString, "(?<=nm).*").ToString.Replace("/", ""), Long))).ToList
 
@@ -141,7 +141,7 @@ Public Class IMDB
         If index > 0 Then
             indexB = html.IndexOf("</div>", index)
             Dim matches As MatchCollection = Regex.Matches(html.Substring(index, indexB - index), a_pattern)
-            Dim GenreList = (From M As Match In matches
+            Dim GenreList = (From M As Match In matches.Cast(Of Match)()
                              Let Name As String = M.Groups("name").ToString
                              Where Not Name.Contains("more")
                              Select Name).ToList
@@ -187,7 +187,7 @@ Public Class IMDB
         If index > 0 Then
             indexB = html.IndexOf("</div>", index)
             Dim matches3 As MatchCollection = Regex.Matches(html.Substring(index, indexB - index), a_pattern)
-            Dim Langs = From M1 As Match In matches3
+            Dim Langs = From M1 As Match In matches3.Cast(Of Match)()
                         Select Lang = M1.Groups("name").ToString
             ' Languages is Nothing when the page has no Language heading, so callers must check
             ' for it.
@@ -288,7 +288,7 @@ Public Class IMDB
                 Dim pa As String = Regex.Match(html.Substring(StartIndex, EndIndex - StartIndex), table_pattern).ToString
                 Dim rows As MatchCollection = Regex.Matches(pa, tr_pattern)
 
-                PartialMovies = From Mtr As Match In rows
+                PartialMovies = From Mtr As Match In rows.Cast(Of Match)()
                                 Let M As Match = Regex.Match(Mtr.ToString, a_pattern)
                                 Where Not M.Groups("name").ToString.Contains("<img")
                                 Select New Movie(CType(Regex.Match(M.Groups("url").ToString, Code_regex).ToString, Long), HttpUtility.HtmlDecode(M.Groups("name").ToString))
@@ -315,7 +315,7 @@ REGEX:
             Dim rows2 As MatchCollection = Regex.Matches(pa2, tr_pattern)
 
 
-            Dim TitleMovies = From Mtr As Match In rows2
+            Dim TitleMovies = From Mtr As Match In rows2.Cast(Of Match)()
                                 Let M As Match = Regex.Match(Mtr.ToString, a_pattern)
                                 Where Not M.Groups("name").ToString.Contains("<img")
                                 Select New Movie(CType(Regex.Match(M.Groups("url").ToString, Code_regex).ToString, Long), HttpUtility.HtmlDecode(M.Groups("name").ToString))
