@@ -245,6 +245,7 @@ Public Class IMDB
                 html = New StreamReader(New GZipStream(Find_W.GetResponseStream, CompressionMode.Decompress)).ReadToEnd()
             Else : html = New StreamReader(Find_W.GetResponseStream).ReadToEnd
             End If
+            Find_W.Close()
 
 
             ' When the find page redirects straight to a title, the response URI holds the code.

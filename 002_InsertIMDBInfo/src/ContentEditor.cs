@@ -86,6 +86,12 @@ namespace InsertIMDBInfo
             // Shell execute lets the link open in the default browser.
             prc.StartInfo.UseShellExecute = true;
             prc.StartInfo.FileName = m_settings.IMDbLink;
+            // Mono's shell execute hands no link to the desktop, so there it goes to xdg-open.
+            if (Environment.OSVersion.Platform == PlatformID.Unix)
+            {
+                prc.StartInfo.FileName = "xdg-open";
+                prc.StartInfo.Arguments = m_settings.IMDbLink;
+            }
             prc.Start();
         }
 
@@ -163,7 +169,7 @@ namespace InsertIMDBInfo
 
         private void lnkDefault_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            m_default.DefaultTemplate = SetCustomTemplate();
+            m_default.DefaultTemplate = m_settings.CustomTemplate;
         }
         #endregion
 
