@@ -94,6 +94,7 @@ namespace ImdbSite
             {
                 string path = context.Request.Url.AbsolutePath;
                 Match code = Regex.Match(path, @"^/(title/tt|name/nm)(\d+)/?$");
+                long number = code.Success ? long.Parse(code.Groups[2].Value) : 0;
                 byte[] body = null;
                 string type = "text/html; charset=utf-8";
                 if (path == "/find")
@@ -109,10 +110,10 @@ namespace ImdbSite
                     }
                     body = Encoding.UTF8.GetBytes(page);
                 }
-                else if (code.Success && code.Groups[1].Value == "title/tt" && Films.ContainsKey(long.Parse(code.Groups[2].Value)))
-                    body = Encoding.UTF8.GetBytes(TitlePage(Films[long.Parse(code.Groups[2].Value)]));
-                else if (code.Success && code.Groups[1].Value == "name/nm" && People.ContainsKey(long.Parse(code.Groups[2].Value)))
-                    body = Encoding.UTF8.GetBytes(NamePage(long.Parse(code.Groups[2].Value)));
+                else if (code.Groups[1].Value == "title/tt" && Films.ContainsKey(number))
+                    body = Encoding.UTF8.GetBytes(TitlePage(Films[number]));
+                else if (code.Groups[1].Value == "name/nm" && People.ContainsKey(number))
+                    body = Encoding.UTF8.GetBytes(NamePage(number));
                 else if (path.StartsWith("/images/") && path.EndsWith(".png"))
                 {
                     body = BlankPng();

@@ -59,9 +59,9 @@ namespace WriterHost
 
         public MainForm(string pluginPath)
         {
-            Type type = Assembly.LoadFrom(pluginPath).GetTypes().First(t => t.GetCustomAttributes(typeof(WriterPluginAttribute), false).Length > 0);
-            WriterPluginAttribute plugin = (WriterPluginAttribute)type.GetCustomAttributes(typeof(WriterPluginAttribute), false)[0];
-            InsertableContentSourceAttribute insertable = (InsertableContentSourceAttribute)type.GetCustomAttributes(typeof(InsertableContentSourceAttribute), false)[0];
+            Type type = Assembly.LoadFrom(pluginPath).GetTypes().First(t => Attribute.IsDefined(t, typeof(WriterPluginAttribute)));
+            WriterPluginAttribute plugin = (WriterPluginAttribute)Attribute.GetCustomAttribute(type, typeof(WriterPluginAttribute));
+            InsertableContentSourceAttribute insertable = (InsertableContentSourceAttribute)Attribute.GetCustomAttribute(type, typeof(InsertableContentSourceAttribute));
             source = (SmartContentSource)Activator.CreateInstance(type);
             source.Initialize(new HostProperties());
 
