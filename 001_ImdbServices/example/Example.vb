@@ -27,6 +27,10 @@ Module Example
 
         Site.GetMovieInfoAsync(First.ImdbID)
         Done.WaitOne()
+        If Details Is Nothing Then
+            Console.WriteLine("The film's details could not be downloaded.")
+            Return
+        End If
         Console.WriteLine()
         Console.WriteLine("{0} ({1}), rated {2}/10, {3}", Details.Title, Details.Year, Details.Rating, Details.Runtime)
         Console.WriteLine("Tagline: " & Details.Tagline)

@@ -42,14 +42,14 @@ Public Class IMDB
 
         Dim wc As New WebClient
         Dim WebContent As MemoryStream
-        wc.Headers.Add(System.Net.HttpRequestHeader.AcceptEncoding, "gzip,deflate")
+        wc.Headers.Add(System.Net.HttpRequestHeader.AcceptEncoding, "gzip")
         wc.Headers.Add(System.Net.HttpRequestHeader.UserAgent, "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 3.5;)")
         ' Requests go through the proxy configured in Writer.
         wc.Proxy = WindowsLive.Writer.Api.PluginHttpRequest.GetWriterProxy()
 
         WebContent = New MemoryStream(wc.DownloadData(url))
 
-        ' Only a gzip Content-Encoding is decompressed. Any other response is read as plain text.
+        ' Only gzip is asked for and decompressed. Any other response is read as plain text.
         If wc.ResponseHeaders(HttpResponseHeader.ContentEncoding) = "gzip" Then
             html = New StreamReader(New GZipStream(WebContent, CompressionMode.Decompress)).ReadToEnd()
         Else
@@ -63,9 +63,9 @@ Public Class IMDB
         ' Year 1995.
         sTitle = Regex.Match(html, "(?<=<(title)>).*(?=<\/\1>)").ToString ' Select everything between <title> and </title>
         Info.Title = Regex.Match(sTitle, ".*(?=\s\(\d\d\d\d\))").ToString ' Select everything before the year
-        ' If sTitle contains no four-digit number, CInt("") throws and the exception leaves this
-        ' function.
-        Info.Year = CInt(Regex.Match(sTitle, "\b\d\d\d\d").ToString)
+        ' The year is the four-digit number after "(". If sTitle has none, CInt("") throws and the
+        ' exception leaves this function.
+        Info.Year = CInt(Regex.Match(sTitle, "(?<=\()\d\d\d\d\b").ToString)
 
 
         Info.ImageURL = Regex.Match(Regex.Match(html, "(?<=\b(name=""poster"")).*\b[</a>]\b").ToString, "(?<=\b(src=)).*\b(?=[</a>])").ToString.Replace("""", "").Replace("/></", "")
@@ -218,9 +218,11 @@ Public Class IMDB
     Public Sub SearchMovieAsync(ByVal sMovie As String, Optional ByVal bIncludePartialMatches As Boolean = False, Optional ByVal bIncludeExactMatches As Boolean = False)
 
 
-        ' There is no busy check here. RunWorkerAsync throws InvalidOperationException if a lookup
-        ' is still running.
-        BWorker.RunWorkerAsync(New Arguments With {.Search = SearchType.Movies, .Parameter = sMovie, .IncludeExactMatches = bIncludeExactMatches, .IncludePartialMatches = bIncludePartialMatches})
+        ' If a lookup is already running, the search is dropped and no SearchResultsDownloaded
+        ' event follows it.
+        If Not BWorker.IsBusy Then
+            BWorker.RunWorkerAsync(New Arguments With {.Search = SearchType.Movies, .Parameter = sMovie, .IncludeExactMatches = bIncludeExactMatches, .IncludePartialMatches = bIncludePartialMatches})
+        End If
 
     End Sub
 
@@ -238,7 +240,7 @@ Public Class IMDB
             Next
 
             Dim Find_R As WebRequest = WebRequest.Create(Imdb_Find_Prefix)
-            Find_R.Headers.Add(System.Net.HttpRequestHeader.AcceptEncoding, "gzip,deflate")
+            Find_R.Headers.Add(System.Net.HttpRequestHeader.AcceptEncoding, "gzip")
             Dim Find_W As WebResponse = Find_R.GetResponse
 
             If Find_W.Headers(HttpResponseHeader.ContentEncoding) = "gzip" Then
@@ -366,7 +368,7 @@ ExactMatch:
 
     ''' <summary>
     ''' Runs on a worker thread. aGetMovieInfo has no catch, so its exceptions reach
-    ''' RunWorkerCompleted through e.Error, and reading e.Result there rethrows them.
+    ''' RunWorkerCompleted through e.Error, which then raises MovieInfoDownloaded with Nothing.
     ''' </summary>
     Private Sub BW_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BWorker.DoWork
         Dim args As Arguments = CType(e.Argument, Arguments)
@@ -386,6 +388,10 @@ ExactMatch:
     ''' thread, handlers may touch controls.
     ''' </summary>
     Private Sub BW_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BWorker.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            RaiseEvent MovieInfoDownloaded(Nothing)
+            Return
+        End If
         Dim R As Results = CType(e.Result, Results)
         Select Case R.ResultType
             Case SearchType.Movies

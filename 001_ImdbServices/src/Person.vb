@@ -107,7 +107,7 @@ Public Class Person
                 Dim sImgSource As String = Regex.Match(sImage, "(?<=\ssrc="").*(?=""\salt)").ToString
                 ' The memory stream stays open. An image built by FromStream needs its stream for
                 ' as long as the image is used.
-                Me.Portrait = Bitmap.FromStream(New MemoryStream(New WebClient().DownloadData(sImgSource)))
+                Me.Portrait = Bitmap.FromStream(New MemoryStream(cWebPage.DownloadData(sImgSource)))
             End If
 
             DownloadPortrair = True

@@ -99,6 +99,27 @@ Public Class ImdbTests
     End Sub
 
     <Fact>
+    Public Sub ASearchStartedWhileALookupRunsIsDropped()
+        Dim Lookup As New IMDB
+        Dim Answers As Integer = 0
+        Dim Done As New ManualResetEvent(False)
+        AddHandler Lookup.SearchResultsDownloaded, Sub(M As MoviesResultset)
+                                                       Interlocked.Increment(Answers)
+                                                       Done.Set()
+                                                   End Sub
+        Lookup.SearchMovieAsync("matrix")
+        Lookup.SearchMovieAsync("heat")
+        Assert.True(Done.WaitOne(30000), "no SearchResultsDownloaded event")
+        Thread.Sleep(1000)
+        Assert.Equal(1, Answers)
+    End Sub
+
+    <Fact>
+    Public Sub DetailsOfAFilmTheSiteLacksGiveNothing()
+        Assert.Null(Details(9999999))
+    End Sub
+
+    <Fact>
     Public Sub FilmDetailsAreParsedFromItsPage()
         Dim M As Movie = Details(133093)
         Assert.Equal("The Matrix", M.Title)

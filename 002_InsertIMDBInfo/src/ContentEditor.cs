@@ -93,6 +93,7 @@ namespace InsertIMDBInfo
                 prc.StartInfo.Arguments = m_settings.IMDbLink;
             }
             prc.Start();
+            prc.Dispose();
         }
 
         private void chbxTitle_CheckedChanged(object sender, EventArgs e)

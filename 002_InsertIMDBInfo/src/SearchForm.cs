@@ -85,6 +85,13 @@ namespace InsertIMDBInfo
 
         void m_imdb_MovieInfoDownloaded(Movie M)
         {
+            if (M == null)
+            {
+                btnSearch.Enabled = true;
+                btnOK.Enabled = true;
+                lblStatus.Text = "The film's details could not be downloaded.";
+                return;
+            }
             m_movie = M;
             DialogResult = DialogResult.OK;
         }

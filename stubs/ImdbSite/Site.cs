@@ -6,6 +6,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using System.IO.Compression;
 using System.Linq;
 using System.Net;
 using System.Text;
@@ -124,6 +125,15 @@ namespace ImdbSite
                     response.StatusCode = 404;
                     body = Encoding.UTF8.GetBytes("<html><body>Not found</body></html>\n");
                 }
+                // The page is compressed as the request allows; deflate is taken first when both are.
+                string accepted = context.Request.Headers["Accept-Encoding"] ?? "";
+                foreach (string encoding in new[] { "deflate", "gzip" })
+                    if (accepted.Contains(encoding))
+                    {
+                        body = Compress(body, encoding);
+                        response.AddHeader("Content-Encoding", encoding);
+                        break;
+                    }
                 response.ContentType = type;
                 response.ContentLength64 = body.Length;
                 response.OutputStream.Write(body, 0, body.Length);
@@ -133,6 +143,16 @@ namespace ImdbSite
             {
                 Console.Error.WriteLine(e);
                 response.Abort();
+            }
+        }
+
+        private static byte[] Compress(byte[] body, string encoding)
+        {
+            using (MemoryStream packed = new MemoryStream())
+            {
+                using (Stream stream = encoding == "gzip" ? (Stream)new GZipStream(packed, CompressionMode.Compress) : new DeflateStream(packed, CompressionMode.Compress))
+                    stream.Write(body, 0, body.Length);
+                return packed.ToArray();
             }
         }
 
