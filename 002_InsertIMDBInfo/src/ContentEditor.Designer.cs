@@ -25,9 +25,9 @@ namespace InsertIMDBInfo
         private PluginSettings m_settings;
         private PluginSettings m_default;
         private ComboBox cbAlignment;
-        private Label label1;
+        private Label lblAlignment;
         private ComboBox cbTemplates;
-        private Label label2;
+        private Label lblTemplate;
         private GroupBox grpTemplate;
         private LinkLabel lnkDefault;
         #endregion
@@ -58,9 +58,9 @@ namespace InsertIMDBInfo
             this.chbxTitle = new System.Windows.Forms.CheckBox();
             this.lnklblImdbLink = new System.Windows.Forms.LinkLabel();
             this.grpOptions = new System.Windows.Forms.GroupBox();
-            this.label1 = new System.Windows.Forms.Label();
+            this.lblAlignment = new System.Windows.Forms.Label();
             this.cbAlignment = new System.Windows.Forms.ComboBox();
-            this.label2 = new System.Windows.Forms.Label();
+            this.lblTemplate = new System.Windows.Forms.Label();
             this.cbTemplates = new System.Windows.Forms.ComboBox();
             this.grpTemplate = new System.Windows.Forms.GroupBox();
             this.lnkDefault = new System.Windows.Forms.LinkLabel();
@@ -167,7 +167,7 @@ namespace InsertIMDBInfo
             // 
             this.grpOptions.Controls.Add(this.grpTemplate);
             this.grpOptions.Controls.Add(this.cbAlignment);
-            this.grpOptions.Controls.Add(this.label1);
+            this.grpOptions.Controls.Add(this.lblAlignment);
             this.grpOptions.Location = new System.Drawing.Point(5, 50);
             this.grpOptions.Name = "grpOptions";
             this.grpOptions.Size = new System.Drawing.Size(153, 174);
@@ -175,14 +175,14 @@ namespace InsertIMDBInfo
             this.grpOptions.TabStop = false;
             this.grpOptions.Text = "Options";
             // 
-            // label1
+            // lblAlignment
             // 
-            this.label1.AutoSize = true;
-            this.label1.Location = new System.Drawing.Point(14, 23);
-            this.label1.Name = "label1";
-            this.label1.Size = new System.Drawing.Size(56, 13);
-            this.label1.TabIndex = 0;
-            this.label1.Text = "Alignment:";
+            this.lblAlignment.AutoSize = true;
+            this.lblAlignment.Location = new System.Drawing.Point(14, 23);
+            this.lblAlignment.Name = "lblAlignment";
+            this.lblAlignment.Size = new System.Drawing.Size(56, 13);
+            this.lblAlignment.TabIndex = 0;
+            this.lblAlignment.Text = "Alignment:";
             // 
             // cbAlignment
             // 
@@ -196,16 +196,16 @@ namespace InsertIMDBInfo
             this.cbAlignment.Name = "cbAlignment";
             this.cbAlignment.Size = new System.Drawing.Size(121, 21);
             this.cbAlignment.TabIndex = 1;
-            this.cbAlignment.SelectedIndexChanged += new System.EventHandler(this.comboBox1_SelectedIndexChanged);
+            this.cbAlignment.SelectedIndexChanged += new System.EventHandler(this.cbAlignment_SelectedIndexChanged);
             // 
-            // label2
+            // lblTemplate
             // 
-            this.label2.AutoSize = true;
-            this.label2.Location = new System.Drawing.Point(6, 16);
-            this.label2.Name = "label2";
-            this.label2.Size = new System.Drawing.Size(54, 13);
-            this.label2.TabIndex = 2;
-            this.label2.Text = "Template:";
+            this.lblTemplate.AutoSize = true;
+            this.lblTemplate.Location = new System.Drawing.Point(6, 16);
+            this.lblTemplate.Name = "lblTemplate";
+            this.lblTemplate.Size = new System.Drawing.Size(54, 13);
+            this.lblTemplate.TabIndex = 2;
+            this.lblTemplate.Text = "Template:";
             // 
             // cbTemplates
             // 
@@ -225,7 +225,7 @@ namespace InsertIMDBInfo
             // grpTemplate
             // 
             this.grpTemplate.Controls.Add(this.lnkDefault);
-            this.grpTemplate.Controls.Add(this.label2);
+            this.grpTemplate.Controls.Add(this.lblTemplate);
             this.grpTemplate.Controls.Add(this.cbTemplates);
             this.grpTemplate.Location = new System.Drawing.Point(6, 74);
             this.grpTemplate.Name = "grpTemplate";

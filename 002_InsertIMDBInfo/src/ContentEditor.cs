@@ -126,7 +126,7 @@ namespace InsertIMDBInfo
             OnContentEdited();
         }
 
-        private void comboBox1_SelectedIndexChanged(object sender, EventArgs e)
+        private void cbAlignment_SelectedIndexChanged(object sender, EventArgs e)
         {
             // The alignment is stored as the item index (0 Left, 1 Right, 2 None).
             m_settings.Alignment = cbAlignment.SelectedIndex;
