@@ -164,8 +164,7 @@ namespace InsertIMDBInfo
             // The field order (actors, description, image, title, year) must match the indexes
             // read in ApplyTemplate. For example, Actors and Title checked gives
             // "True,False,False,True,False".
-            string custom = String.Format("{0},{1},{2},{3},{4}", chbxActors.Checked.ToString(), chbxDescription.Checked.ToString(), chbxImage.Checked.ToString(), chbxTitle.Checked.ToString(), chbxYear.Checked.ToString());
-            return custom;
+            return String.Format("{0},{1},{2},{3},{4}", chbxActors.Checked.ToString(), chbxDescription.Checked.ToString(), chbxImage.Checked.ToString(), chbxTitle.Checked.ToString(), chbxYear.Checked.ToString());
         }
 
         private void lnkDefault_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)

@@ -156,8 +156,7 @@ namespace InsertIMDBInfo
                 // than being skipped.
                 options_list.Add(Convert.ToBoolean(item));
             }
-            bool[] workingoptions = options_list.ToArray();
-            return workingoptions;
+            return options_list.ToArray();
         }
     }
 }
