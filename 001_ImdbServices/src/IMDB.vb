@@ -281,7 +281,7 @@ Public Class IMDB
 
             ' Partial Matches
             If Not bIncludePartialMatches Then
-                GoTo REGEX
+                GoTo ApproxMatches
             End If
             StartIndex = html.IndexOf("Titles (Partial Matches)")
             ' Find Matches
@@ -299,7 +299,7 @@ Public Class IMDB
             End If
 
             ' Title Matches
-REGEX:
+ApproxMatches:
             ' Approximate matches are merged into PartialMatches. When partial matches were not
             ' requested, PartialMovies is Nothing and only approximate matches are listed.
             StartIndex = html.IndexOf("Titles (Approx Matches)")
