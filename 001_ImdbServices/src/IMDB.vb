@@ -87,19 +87,19 @@ Public Class IMDB
         TableStr = Regex.Match(html, table_pattern).ToString
 
         Dim matchesO As MatchCollection = Regex.Matches(TableStr, "<tr\sclass=""odd"">(.*?)</tr>")
-        Dim matchese As MatchCollection = Regex.Matches(TableStr, "<tr\sclass=""even"">(.*?)</tr>")
+        Dim matchesE As MatchCollection = Regex.Matches(TableStr, "<tr\sclass=""even"">(.*?)</tr>")
 
         ' Odd and even rows are queried separately, and Union puts every odd row before the even
         ' ones, so page order is not kept.
         Dim listO = From Mtr As Match In matchesO.Cast(Of Match)()
                     Let M As Match = Regex.Match(Regex.Match(Mtr.ToString, "<td\sclass=""nm"">(.*?)</td>").ToString, a_pattern)
                     Let chr As String = Regex.Match(Mtr.ToString, "(?<=<td\sclass=""char"">)(.*?)(?=</td>)").ToString
-                    Select New Person(HttpUtility.HtmlDecode(M.Groups("name").ToString), HttpUtility.HtmlDecode(chr.ToString), CType(Regex.Match(M.Groups("url").ToString, "(?<=nm).*").ToString.Replace("/", ""), Long))
+                    Select New Person(HttpUtility.HtmlDecode(M.Groups("name").ToString), HttpUtility.HtmlDecode(chr), CType(Regex.Match(M.Groups("url").ToString, "(?<=nm).*").ToString.Replace("/", ""), Long))
 
-        Dim listE = From Mtr As Match In matchese.Cast(Of Match)()
+        Dim listE = From Mtr As Match In matchesE.Cast(Of Match)()
                     Let M As Match = Regex.Match(Regex.Match(Mtr.ToString, "<td\sclass=""nm"">(.*?)</td>").ToString, a_pattern)
                     Let chr As String = Regex.Match(Mtr.ToString, "(?<=<td\sclass=""char"">)(.*?)(?=</td>)").ToString
-                    Select New Person(HttpUtility.HtmlDecode(M.Groups("name").ToString), HttpUtility.HtmlDecode(chr.ToString), CType(Regex.Match(M.Groups("url").ToString, "(?<=nm).*").ToString.Replace("/", ""), Long))
+                    Select New Person(HttpUtility.HtmlDecode(M.Groups("name").ToString), HttpUtility.HtmlDecode(chr), CType(Regex.Match(M.Groups("url").ToString, "(?<=nm).*").ToString.Replace("/", ""), Long))
 
 
         Dim List = listO.Union(listE).ToList
@@ -345,11 +345,11 @@ ExactMatch:
             ExactMoviesStr = Regex.Match(html.Substring(StartIndex, EndIndex - StartIndex), table_pattern).ToString
             Dim ExactMatches As MatchCollection = Regex.Matches(ExactMoviesStr, tr_pattern)
 
-            Dim ExactMOvies = From Mtr In ExactMatches
+            Dim ExactMovies = From Mtr In ExactMatches
                                 Let M As Match = Regex.Match(Mtr.ToString, a_pattern)
                                 Where Not M.Groups("name").ToString.Contains("<img")
                                 Select New Movie(CType(Regex.Match(M.Groups("url").ToString, Code_regex).ToString, Long), HttpUtility.HtmlDecode(M.Groups("name").ToString))
-            ResultSet.ExactMatches = ExactMOvies.ToList
+            ResultSet.ExactMatches = ExactMovies.ToList
 
             Return ResultSet
 
